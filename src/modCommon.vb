@@ -553,11 +553,11 @@ Module modRegistry
     ''' </summary>
     Friend Property RegistryValue_DWord(N As Integer) As Integer
         Get
-            Dim value As Integer = CurrentUserRegistryValue("Software\" & GetMyGUID(), "00", Microsoft.Win32.RegistryValueKind.DWord)
+            Dim value As Integer = CurrentUserRegistryValue("Software\" & GetMyGUID(), N.ToString("00"), Microsoft.Win32.RegistryValueKind.DWord)
             If IsNothing(value) Then Return 0 Else Return value
         End Get
         Set(value As Integer)
-            CurrentUserRegistryValue("Software\" & GetMyGUID(), "00", Microsoft.Win32.RegistryValueKind.DWord) = value
+            CurrentUserRegistryValue("Software\" & GetMyGUID(), N.ToString("00"), Microsoft.Win32.RegistryValueKind.DWord) = value
         End Set
     End Property
 
