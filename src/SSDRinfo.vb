@@ -28,6 +28,7 @@ Public Class SSDRinfo
                 If WindowHandle = 0 Then
                     WindowBounds = New RECT
                     IsMinimized = True
+                    Success = True
                 Else
                     GetWindowRect(WindowHandle, WindowBounds)
                     IsMinimized = IsIconic(WindowHandle)
