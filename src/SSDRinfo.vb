@@ -77,8 +77,8 @@ Public Class SSDRinfo
 
         Catch ex As Exception
 
-            ' WMI errors are swallowed, so the caller sees no process and no message.
-            Return Nothing
+            ' The error goes on to the caller, which returns its message.
+            Throw
 
         End Try
 

@@ -530,18 +530,18 @@ Module modRegistry
     ''' </summary>
     Friend Property CurrentUserRegistryValue(strKeyName As String, strValueName As String, ValueType As Microsoft.Win32.RegistryValueKind) As Object
         Get
-            Dim rk As Microsoft.Win32.RegistryKey
-            rk = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(strKeyName, False) 'Open registry key for reading
-            If IsNothing(rk) Then
-                Return Nothing
-            Else
-                Return rk.GetValue(strValueName, Nothing)
-            End If
+            Using rk As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(strKeyName, False) 'Open registry key for reading
+                If IsNothing(rk) Then
+                    Return Nothing
+                Else
+                    Return rk.GetValue(strValueName, Nothing)
+                End If
+            End Using
         End Get
         Set(value As Object)
             ' CreateSubKey works relative to HKEY_CURRENT_USER and makes sure the key exists
             ' before the value is written.
-            My.Computer.Registry.CurrentUser.CreateSubKey(strKeyName) 'Create or open the subkey 
+            My.Computer.Registry.CurrentUser.CreateSubKey(strKeyName).Close() 'Create or open the subkey 
             ' Registry.SetValue needs the full path including the hive name, hence the explicit
             ' prefix here.
             My.Computer.Registry.SetValue("HKEY_CURRENT_USER\" & strKeyName, strValueName, value, ValueType) 'Write the registry value
@@ -651,7 +651,7 @@ Module modEnumWindows
     ''' </summary>
     ''' <param name="errorMessage">Error message returned it procedure is not successful.</param>
     ''' <returns>Boolean value indicating whether the procedure was successful.</returns>
-    Public Function getWindowList(Optional errorMessage As String = "") As Boolean
+    Public Function getWindowList(Optional ByRef errorMessage As String = "") As Boolean
         WindowList.Clear()
         Try
             ' The local reference keeps the delegate alive for the whole synchronous EnumWindows
