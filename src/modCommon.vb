@@ -638,10 +638,10 @@ Module modEnumWindows
     End Function
 
     Public Delegate Function MyDelegateCallBack(ByVal hwnd As Integer, ByVal lParam As Integer) As Boolean
-    Public Declare Function EnumWindows Lib "user32" (ByVal x As MyDelegateCallBack, ByVal y As Integer) As Integer
+    Public Declare Function EnumWindows Lib "user32" (ByVal lpEnumFunc As MyDelegateCallBack, ByVal lParam As Integer) As Integer
     Public Declare Function IsWindowVisible Lib "user32" (ByVal hwnd As IntPtr) As Boolean
     Public Declare Function IsIconic Lib "user32" (ByVal hwnd As IntPtr) As Boolean
-    Public Declare Auto Function GetWindowText Lib "user32" (ByVal hWnd As IntPtr, ByVal lpClassName As System.Text.StringBuilder, ByVal nMaxCount As Integer) As Integer
+    Public Declare Auto Function GetWindowText Lib "user32" (ByVal hWnd As IntPtr, ByVal lpString As System.Text.StringBuilder, ByVal nMaxCount As Integer) As Integer
 
 
 #End Region
