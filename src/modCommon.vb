@@ -265,7 +265,6 @@ Module modData
     Friend Function GetDataSetValue(ByRef ds As DataSet, strTable As String, strIndexColumn As String, strIndexValue As String, strValueColumn As String, ByRef strValue As String, Optional strDefault As String = Nothing, Optional ByRef ErrMsg As String = "") As Boolean
         Dim dr() As DataRow
         Try
-            Dim strCriteria As String = strIndexColumn & " = '" & strIndexValue & "'"
             'Get the needed record
             dr = ds.Tables(strTable).Select(strIndexColumn & " = '" & Replace(strIndexValue, "'", "''") & "'")
             ' A default counts as provided whenever it is not Nothing. An empty string default
