@@ -62,7 +62,8 @@ int GetWindowText(intptr_t hwnd, char *buffer, int size) {
         return 0;
     buffer[0] = '\0';
     if (d && XFetchName(d, (Window)hwnd, &name) && name) {
-        length = strlen(name) < (size_t)size ? (int)strlen(name) : size - 1;
+        size_t name_length = strlen(name);
+        length = name_length < (size_t)size ? (int)name_length : size - 1;
         memcpy(buffer, name, length);
         buffer[length] = '\0';
         XFree(name);
